@@ -611,7 +611,7 @@ Public Class EFSnet2
                     lines.Add(String.Join(",", t.ID, t.Type, t.Status, Money(t.Amount), t.ReferenceNumber, t.ParentID, t.ApprovalNumber, t.TransactionDate, t.TransactionTime))
                 Next
                 ItemCount = CStr(found.Count)
-                QueryData = String.Join(vbCrLf, lines)
+                QueryData = String.Join(vbLf, lines)
                 QueryDataSize = CStr(QueryData.Length)
                 Return 0
             Catch ex As Refusal
@@ -651,7 +651,7 @@ Public Class EFSnet2
                     lines.Add(typeGroup.Key & "," & typeGroup.Count() & "," & Money(typeGroup.Sum(Function(t) t.Amount)))
                 Next
                 ItemCount = CStr(found.Count)
-                QueryData = String.Join(vbCrLf, lines)
+                QueryData = String.Join(vbLf, lines)
                 QueryDataSize = CStr(QueryData.Length)
                 Return 0
             Catch ex As Refusal

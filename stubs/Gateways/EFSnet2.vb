@@ -57,6 +57,20 @@ Public Class EFSnet2
         Return Trim(number)
     End Function
 
+    ''' <summary>
+    ''' Keeps an authorization or charge of a valid card, with the address and card code checks
+    ''' it made: AVS Y street and postal code given, Z postal code only, N no postal code; CVV M a
+    ''' 3 or 4 digit code, N another code, P none.
+    ''' </summary>
+    Private Shared Function CardSale(ByVal type As String, ByVal reference As String, ByVal amountText As String, ByVal number As String, _
+            ByVal month As String, ByVal year As String, ByVal billingAddress As String, ByVal billingPostalCode As String, _
+            ByVal cardCode As String, ByRef avsResponseCode As String, ByRef cvvResponseCode As String) As Kept
+        Dim t As Kept = Keep(type, CheckAmount(amountText), reference, CheckCard(number, month, year))
+        avsResponseCode = If(Trim(billingPostalCode) = "", "N", If(Trim(billingAddress) = "", "Z", "Y"))
+        cvvResponseCode = If(Trim(cardCode) = "", "P", If(cardCode Like "###" Or cardCode Like "####", "M", "N"))
+        Return t
+    End Function
+
     Private Shared Function RoutingValid(ByVal routing As String) As Boolean
         routing = Trim(routing)
         If routing.Length <> 9 OrElse Not routing.All(AddressOf Char.IsDigit) Then Return False
@@ -205,11 +219,8 @@ Public Class EFSnet2
         SyncLock Transactions
             Try
                 CheckStore(StoreID, StoreKey)
-                Dim t As Kept = Keep("CreditCardAuthorize", CheckAmount(TransactionAmount), ReferenceNumber, CheckCard(AccountNumber, ExpirationMonth, ExpirationYear))
-                ' Y: street and postal code given, Z: postal code only, N: no postal code.
-                AVSResponseCode = If(Trim(BillingPostalCode) = "", "N", If(Trim(BillingAddress) = "", "Z", "Y"))
-                ' M: a 3 or 4 digit code, N: another code, P: none given.
-                CVVResponseCode = If(Trim(CardVerificationValue) = "", "P", If(CardVerificationValue Like "###" Or CardVerificationValue Like "####", "M", "N"))
+                Dim t As Kept = CardSale("CreditCardAuthorize", ReferenceNumber, TransactionAmount, AccountNumber, ExpirationMonth, ExpirationYear, _
+                    BillingAddress, BillingPostalCode, CardVerificationValue, AVSResponseCode, CVVResponseCode)
                 ApprovalNumber = t.ApprovalNumber
                 AuthorizationNumber = t.ApprovalNumber
                 Return Approve(t, ResultCode, ResultMessage, TransactionID, TransactionDate, TransactionTime)
@@ -238,11 +249,8 @@ Public Class EFSnet2
         SyncLock Transactions
             Try
                 CheckStore(StoreID, StoreKey)
-                Dim t As Kept = Keep("CreditCardCharge", CheckAmount(TransactionAmount), ReferenceNumber, CheckCard(AccountNumber, ExpirationMonth, ExpirationYear))
-                ' Y: street and postal code given, Z: postal code only, N: no postal code.
-                AVSResponseCode = If(Trim(BillingPostalCode) = "", "N", If(Trim(BillingAddress) = "", "Z", "Y"))
-                ' M: a 3 or 4 digit code, N: another code, P: none given.
-                CVVResponseCode = If(Trim(CardVerificationValue) = "", "P", If(CardVerificationValue Like "###" Or CardVerificationValue Like "####", "M", "N"))
+                Dim t As Kept = CardSale("CreditCardCharge", ReferenceNumber, TransactionAmount, AccountNumber, ExpirationMonth, ExpirationYear, _
+                    BillingAddress, BillingPostalCode, CardVerificationValue, AVSResponseCode, CVVResponseCode)
                 ApprovalNumber = t.ApprovalNumber
                 AuthorizationNumber = t.ApprovalNumber
                 Return Approve(t, ResultCode, ResultMessage, TransactionID, TransactionDate, TransactionTime)

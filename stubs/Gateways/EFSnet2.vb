@@ -184,6 +184,15 @@ Public Class EFSnet2
             AndAlso Trim(timeBegin) <= k.TransactionTime AndAlso (Trim(timeEnd) = "" OrElse k.TransactionTime <= Trim(timeEnd)))
     End Function
 
+    ''' <summary>Fills a query's three result fields and returns its response code.</summary>
+    Private Shared Function QueryAnswer(ByVal code As Integer, ByVal count As Integer, ByVal data As String, ByRef itemCount As String, _
+            ByRef queryDataSize As String, ByRef queryData As String) As Integer
+        itemCount = CStr(count)
+        queryData = data
+        queryDataSize = CStr(data.Length)
+        Return code
+    End Function
+
 
     <WebMethod()> _
     Public Function SystemCheck(ByVal StoreID As String, ByVal StoreKey As String, _
@@ -618,15 +627,9 @@ Public Class EFSnet2
                 For Each t As Kept In found
                     lines.Add(String.Join(",", t.ID, t.Type, t.Status, Money(t.Amount), t.ReferenceNumber, t.ParentID, t.ApprovalNumber, t.TransactionDate, t.TransactionTime))
                 Next
-                ItemCount = CStr(found.Count)
-                QueryData = String.Join(vbLf, lines)
-                QueryDataSize = CStr(QueryData.Length)
-                Return 0
+                Return QueryAnswer(0, found.Count, String.Join(vbLf, lines), ItemCount, QueryDataSize, QueryData)
             Catch ex As Refusal
-                ItemCount = "0"
-                QueryData = ex.Message
-                QueryDataSize = CStr(QueryData.Length)
-                Return ex.Code
+                Return QueryAnswer(ex.Code, 0, ex.Message, ItemCount, QueryDataSize, QueryData)
             End Try
         End SyncLock
     End Function
@@ -658,15 +661,9 @@ Public Class EFSnet2
                 For Each typeGroup In found.GroupBy(Function(t) t.Type)
                     lines.Add(typeGroup.Key & "," & typeGroup.Count() & "," & Money(typeGroup.Sum(Function(t) t.Amount)))
                 Next
-                ItemCount = CStr(found.Count)
-                QueryData = String.Join(vbLf, lines)
-                QueryDataSize = CStr(QueryData.Length)
-                Return 0
+                Return QueryAnswer(0, found.Count, String.Join(vbLf, lines), ItemCount, QueryDataSize, QueryData)
             Catch ex As Refusal
-                ItemCount = "0"
-                QueryData = ex.Message
-                QueryDataSize = CStr(QueryData.Length)
-                Return ex.Code
+                Return QueryAnswer(ex.Code, 0, ex.Message, ItemCount, QueryDataSize, QueryData)
             End Try
         End SyncLock
     End Function

@@ -4,11 +4,46 @@ Imports TorriTra.CC.WorldPay
 ''' LocalProcessor inside a request, against the WorldPay stand-in at the Live URL setting.
 ''' </summary>
 Public Class WorldPayProcessorTests
-    Private Shared Function Processor(Optional ByVal mode As String = "0") As LocalProcessor
+    Private Shared Function Processor(Optional ByVal mode As String = "0", Optional ByVal liveURL As String = Nothing) As LocalProcessor
         InsideARequest()
         Return Configured(Of LocalProcessor)("UserID", "211616", "Password", "wp-password", "Mode", mode, _
-            "LiveURL", Gateways & "/wcc/authorise", "CurrencyCode", "USD")
+            "LiveURL", If(liveURL, Gateways & "/wcc/authorise"), "CurrencyCode", "USD")
     End Function
+
+    ''' <summary>
+    ''' Charges with this billing country at a listener on a free port that approves it, and
+    ''' returns the country field that the listener was sent.
+    ''' </summary>
+    Private Shared Function CountrySent(ByVal country As String) As String
+        Dim freePort As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        freePort.Start()
+        Dim url As String = "http://127.0.0.1:" & CType(freePort.LocalEndpoint, Net.IPEndPoint).Port & "/"
+        freePort.Stop()
+        Using listener As New Net.HttpListener
+            listener.Prefixes.Add(url)
+            listener.Start()
+            Dim sent As Task(Of String) = Task.Run(Function()
+                Dim context As Net.HttpListenerContext = listener.GetContext()
+                Dim form As String = New IO.StreamReader(context.Request.InputStream).ReadToEnd()
+                Dim reply() As Byte = Text.Encoding.ASCII.GetBytes("A,00000001,cardbe.msg.authorised")
+                context.Response.OutputStream.Write(reply, 0, reply.Length)
+                context.Response.Close()
+                Return Web.HttpUtility.ParseQueryString(form)("country")
+            End Function)
+            Dim payment As CreditCardTerminal = Terminal()
+            payment.Country = country
+            Assert.True(Processor("0", url).Charge(payment), payment.ResponseMessage)
+            Return sent.Result
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub CountryIsSentAsItsTwoLetterCode()
+        Assert.Equal("US", CountrySent("US"))
+        Assert.Equal("US", CountrySent("USA"))
+        Assert.Equal("GB", CountrySent(" gbr "))
+        Assert.Equal("GB", CountrySent("United Kingdom"))
+    End Sub
 
     <Fact>
     Public Sub AuthorizeInTestMode()

@@ -151,10 +151,18 @@ Public Class LocalGateway
                 ' spaces in a row.
                 Me.propertyList.Add("address", Me.Address.Street1 & " " & Me.Address.Street2 & " " & Me.Address.City & ", " & Me.Address.State)
                 Me.propertyList.Add("postcode", Me.Address.Zip)
-                ' Values longer than two characters keep only their last two. A 5-character
-                ' value, for example, becomes Substring(3, 2).
+                ' A three-letter code or an English country name, such as "USA" or "United
+                ' Kingdom", is sent as its two-letter code; a value that names no region as it is.
                 If Me.Address.Country.Trim.Length > 2 Then
-                    Me.propertyList.Add("country", Me.Address.Country.Substring(Me.Address.Country.Trim.Length - 2, 2))
+                    Dim country As String = Me.Address.Country.Trim
+                    For Each culture As CultureInfo In CultureInfo.GetCultures(CultureTypes.SpecificCultures)
+                        Dim region As New RegionInfo(culture.Name)
+                        If String.Compare(country, region.ThreeLetterISORegionName, True) = 0 OrElse String.Compare(country, region.EnglishName, True) = 0 Then
+                            country = region.TwoLetterISORegionName
+                            Exit For
+                        End If
+                    Next
+                    Me.propertyList.Add("country", country)
                 Else
                     Me.propertyList.Add("country", Me.Address.Country)
                 End If

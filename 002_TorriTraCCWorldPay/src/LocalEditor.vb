@@ -264,7 +264,7 @@ Public Class LocalEditor
         Get
             Me.EnsureChildControls()
             ' Any non-empty text in the box is returned as typed.
-            If (Me._TestURL.Text.Trim.Length < 0) Then
+            If (Me._TestURL.Text.Trim.Length = 0) Then
                 Return "https://cart.bamart.com/payment.mart"
             End If
             Return Me._TestURL.Text
@@ -295,7 +295,7 @@ Public Class LocalEditor
         Public Property LiveURL() As String
         Get
             Me.EnsureChildControls()
-            If (Me._LiveURL.Text.Trim.Length < 0) Then
+            If (Me._LiveURL.Text.Trim.Length = 0) Then
                 Return "https://cart.bamart.com/settlement.mart"
             End If
             Return Me._LiveURL.Text

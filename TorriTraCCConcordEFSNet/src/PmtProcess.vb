@@ -1,6 +1,5 @@
 Option Strict On
 Option Explicit On
-Imports System.Web.Services.Protocols
 
 ''' <summary>
 ''' Wraps the gateway's SOAP proxy for one store. Set the input properties, call one of the
@@ -10,12 +9,8 @@ Imports System.Web.Services.Protocols
 ''' </summary>
 Public Class PmtProcess
 
-    ''' <summary>
-    ''' Typed Object but only ever given strings, here and through TestURL and LiveURL. Option
-    ''' Strict forces the CType back to String wherever they are read.
-    ''' </summary>
-    Private m_TestURL As Object = "https://testefsnet.concordebiz.com/EFSnet2.wsdl"
-    Private m_LiveURL As Object = "https://efsnet.concordebiz.com/EFSnet2.wsdl"
+    Private m_TestURL As String = "https://testefsnet.concordebiz.com/EFSnet2.wsdl"
+    Private m_LiveURL As String = "https://efsnet.concordebiz.com/EFSnet2.wsdl"
 
     ''' <summary>
     ''' All fields start as empty strings, never Nothing, so a value the caller leaves unset
@@ -795,7 +790,7 @@ Public Class PmtProcess
     ''' </summary>
     Public Property TestURL() As String
         Get
-            Return CType(m_TestURL, String)
+            Return m_TestURL
         End Get
         Set(ByVal Value As String)
             m_TestURL = Value
@@ -807,7 +802,7 @@ Public Class PmtProcess
     ''' </summary>
     Public Property LiveURL() As String
         Get
-            Return CType(m_LiveURL, String)
+            Return m_LiveURL
         End Get
         Set(ByVal Value As String)
             m_LiveURL = Value
@@ -825,9 +820,9 @@ Public Class PmtProcess
         ' before the call, because the request goes wherever the proxy points when the method
         ' runs.
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ' No error is caught here. A SOAP or network failure propagates to the caller. Because
         ' the assignment runs only after the call returns, ResponseCode then keeps the value
@@ -844,9 +839,9 @@ Public Class PmtProcess
     Public Sub CreditCardAuthorize()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ' Arguments are matched by position and every one is a String. Swapping two of them
         ' still compiles but sends the wrong field, so this order must follow the proxy's
@@ -870,9 +865,9 @@ Public Class PmtProcess
     Public Sub CreditCardCharge()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.CreditCardCharge(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -894,9 +889,9 @@ Public Class PmtProcess
     Public Sub CreditCardVoiceAuthorize()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.CreditCardVoiceAuthorize(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -917,9 +912,9 @@ Public Class PmtProcess
     Public Sub CreditCardSettle()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.CreditCardSettle(StoreID, StoreKey, ApplicationID, _
             ReferenceNumber, CashierNumber, TransactionAmount, SalesTaxAmount, _
@@ -935,9 +930,9 @@ Public Class PmtProcess
     Public Sub CreditCardRefund()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.CreditCardRefund(StoreID, StoreKey, ApplicationID, _
             ReferenceNumber, CashierNumber, TransactionAmount, SalesTaxAmount, _
@@ -953,9 +948,9 @@ Public Class PmtProcess
     Public Sub CreditCardCredit()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.CreditCardCredit(StoreID, StoreKey, ApplicationID, _
             TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, SalesTaxAmount, _
@@ -973,9 +968,9 @@ Public Class PmtProcess
     Public Sub DebitCardCharge()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.DebitCardCharge(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -995,9 +990,9 @@ Public Class PmtProcess
     Public Sub DebitCardCredit()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.DebitCardCredit(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -1017,9 +1012,9 @@ Public Class PmtProcess
     Public Sub VoidTransaction()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.VoidTransaction(StoreID, StoreKey, _
             ApplicationID, TransactionID, m_ResultCode, m_ResultMessage))
@@ -1032,9 +1027,9 @@ Public Class PmtProcess
     Public Sub STARChek()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.STARChek(StoreID, StoreKey, ApplicationID, _
             TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, Currency, _
@@ -1048,9 +1043,9 @@ Public Class PmtProcess
     Public Sub GiftCardCharge()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.GiftCardCharge(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -1071,9 +1066,9 @@ Public Class PmtProcess
     Public Sub GiftCardRefund()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.GiftCardRefund(StoreID, StoreKey, _
             ApplicationID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -1088,9 +1083,9 @@ Public Class PmtProcess
     Public Sub GiftCardCredit()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.GiftCardCredit(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -1108,9 +1103,9 @@ Public Class PmtProcess
     Public Sub GiftCardBalanceInquiry()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.GiftCardBalanceInquiry(StoreID, StoreKey, _
             ApplicationID, TerminalID, CashierNumber, AccountNumber, ExpirationMonth, _
@@ -1125,9 +1120,9 @@ Public Class PmtProcess
     Public Sub GiftCardActivate()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.GiftCardActivate(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -1142,9 +1137,9 @@ Public Class PmtProcess
     Public Sub GiftCardDeactivate()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.GiftCardDeactivate(StoreID, StoreKey, _
             ApplicationID, TerminalID, ReferenceNumber, CashierNumber, TransactionAmount, _
@@ -1161,9 +1156,9 @@ Public Class PmtProcess
     Public Sub QueryTransactions()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ' The two literal empty strings fill positions no property feeds. They are always sent
         ' empty.
@@ -1189,9 +1184,9 @@ Public Class PmtProcess
     Public Sub QueryTransactionTotals()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.QueryTransactionTotals(StoreID, StoreKey, _
             ApplicationID, DeliveryMethod, TransactionID, TerminalID, TransactionType, _
@@ -1216,9 +1211,9 @@ Public Class PmtProcess
     Public Sub TimeOutReversal()
         Dim efs As New EFSnet.EFSnet2
         If m_mode = ProcessingMode.LiveMode Then
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_LiveURL, String)
+            efs.Url = m_LiveURL
         Else
-            DirectCast(efs, WebClientProtocol).Url() = CType(m_TestURL, String)
+            efs.Url = m_TestURL
         End If
         ResponseCode = CStr(efs.TimeOutReversal(StoreID, StoreKey, _
             ApplicationID, ReferenceNumber, TransactionAmount, _

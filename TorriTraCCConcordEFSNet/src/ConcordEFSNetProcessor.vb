@@ -25,8 +25,7 @@ Public Class ConcordEFSNetProcessor
         If (_Editor IsNot Nothing) Then
             Return _Editor.Configure(context) = True
         Else
-            ' Nothing converts to False for a Boolean return.
-            Return Nothing
+            Return False
         End If
     End Function
 
@@ -106,7 +105,7 @@ Public Class ConcordEFSNetProcessor
             End If
 
             ' Specify the customer's billing information
-            pmt.BillingAddress = terminal.AddressLine1 & Chr(32) & terminal.AddressLine2
+            pmt.BillingAddress = terminal.AddressLine1 & " " & terminal.AddressLine2
             pmt.BillingCity = terminal.City
             pmt.BillingCountry = terminal.Country
             pmt.BillingEmail = terminal.EmailAddress
@@ -116,11 +115,11 @@ Public Class ConcordEFSNetProcessor
             pmt.BillingState = terminal.Region
 
             ' Specify the customer's shipping information
-            pmt.ShippingAddress = terminal.AddressLine1 & Chr(32) & terminal.AddressLine2
+            pmt.ShippingAddress = terminal.AddressLine1 & " " & terminal.AddressLine2
             pmt.ShippingCity = terminal.ShipCity
             pmt.ShippingCountry = terminal.ShipCountry
             pmt.ShippingEmail = terminal.EmailAddress
-            pmt.ShippingName = terminal.FirstName & Chr(32) & terminal.LastName
+            pmt.ShippingName = terminal.FirstName & " " & terminal.LastName
             pmt.ShippingPhone = terminal.PhoneNumber
             pmt.ShippingPostalCode = terminal.ShipPostalCode
             pmt.ShippingState = terminal.ShipRegion
@@ -134,17 +133,17 @@ Public Class ConcordEFSNetProcessor
 
             ' Pads a one-digit month, e.g. 3 becomes "03".
             If terminal.CreditCardExpirationMonth.ToString.Length < 2 Then
-                strMonth = CStr("0") & CStr(terminal.CreditCardExpirationMonth)
+                strMonth = "0" & CStr(terminal.CreditCardExpirationMonth)
             Else
                 strMonth = CStr(terminal.CreditCardExpirationMonth)
             End If
 
             ' A year longer than two characters keeps characters 2-3, e.g. 2027 gives "27". A
-            ' shorter year passes through as its number, because Val("") is 0.
+            ' shorter year passes through as it is.
             If terminal.CreditCardExpirationYear.ToString.Length > 2 Then
-                strYear = strYear & terminal.CreditCardExpirationYear.ToString.Substring(2, 2)
+                strYear = terminal.CreditCardExpirationYear.ToString.Substring(2, 2)
             Else
-                strYear = CStr(Val(strYear) + terminal.CreditCardExpirationYear)
+                strYear = CStr(terminal.CreditCardExpirationYear)
             End If
 
             ' Specify the expiration date of the card
@@ -164,9 +163,9 @@ Public Class ConcordEFSNetProcessor
             ' Specify your StoreKey
             pmt.StoreKey = strStoreKey
 
-            ' This holds the processor's response code, not a transaction number; the
-            ' transaction number returned to the store is read from pmt.TransactionID.
-            Dim TransactionID As String = ""
+            ' The processor's response code. The transaction number returned to the store is
+            ' read from pmt.TransactionID.
+            Dim responseCode As String = ""
 
             ' Specify the transaction amount
             Dim strTransAmount As String = Format(terminal.Amount, "########0.00")
@@ -187,7 +186,7 @@ Public Class ConcordEFSNetProcessor
 
                     pmt.CreditCardCharge()
 
-                    TransactionID = pmt.ResponseCode
+                    responseCode = pmt.ResponseCode
 
                 Case "A"
 
@@ -201,7 +200,7 @@ Public Class ConcordEFSNetProcessor
                     pmt.TransactionAmount = strTransAmount
 
                     pmt.CreditCardAuthorize()
-                    TransactionID = pmt.ResponseCode
+                    responseCode = pmt.ResponseCode
 
 
                 Case "P"
@@ -217,10 +216,10 @@ Public Class ConcordEFSNetProcessor
 
                     ' Process the live charge
                     pmt.CreditCardSettle()
-                    TransactionID = pmt.ResponseCode
+                    responseCode = pmt.ResponseCode
 
 
-                ' No processor call is made here, so TransactionID stays empty.
+                ' No processor call is made here, so responseCode stays empty.
                 Case "V"
 
                     ' Specify the original transaction ID number from processing
@@ -248,14 +247,14 @@ Public Class ConcordEFSNetProcessor
 
                     ' Process the live charge
                     pmt.CreditCardRefund()
-                    TransactionID = pmt.ResponseCode
+                    responseCode = pmt.ResponseCode
 
 
             End Select
 
             ' Evaluate the result code to determine whether the transaction
             ' was successful
-            Select Case TransactionID
+            Select Case responseCode
 
                 ' ResponseCode "0" means approved. The string is compared as a number, so a
                 ' non-numeric code throws and ends in the catch. This includes the empty

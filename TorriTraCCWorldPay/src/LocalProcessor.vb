@@ -28,7 +28,7 @@ Public Class LocalProcessor
     Public Overrides Function Configure(ByRef owner As Object, ByVal context As TorriTra.BVC.Interfaces.IConfigurationProvider) As Boolean
         MyBase.Configure(owner, context)
         If _Editor IsNot Nothing Then
-            If _editor.configure(context) = True Then Return True
+            If _Editor.Configure(context) = True Then Return True
         End If
         Return False
     End Function
@@ -84,7 +84,7 @@ Public Class LocalProcessor
             Dim mMode As String = ""
             Dim mLiveURL As String = ""
             Dim mTestURL As String = ""
-            Dim StrBuff As String = ""
+            Dim mOtherURL As String = ""
             Dim mGateway As String = ""
 
             ' USD is used whenever the CurrencyCode setting is absent or Nothing.
@@ -94,7 +94,7 @@ Public Class LocalProcessor
             ' Otherwise the defaults above remain, so a missing provider sends empty
             ' credentials and URLs.
             If _ConfigurationProvider IsNot Nothing Then
-                Dim settings As System.Collections.Hashtable = _configurationProvider.GetAllSettings(Me.ComponentID)
+                Dim settings As System.Collections.Hashtable = _ConfigurationProvider.GetAllSettings(Me.ComponentID)
                 If settings IsNot Nothing Then
                     If settings.Contains("UserID") Then
                         If settings.Item("UserID") IsNot Nothing Then
@@ -128,7 +128,7 @@ Public Class LocalProcessor
                     End If
                     If settings.Contains("OtherURL") Then
                         If settings.Item("OtherURL") IsNot Nothing Then
-                            StrBuff = CType(settings.Item("OtherURL"), String)
+                            mOtherURL = CType(settings.Item("OtherURL"), String)
                         End If
                     End If
                     If settings.Contains("Gateway") Then
@@ -149,7 +149,7 @@ Public Class LocalProcessor
             Dim cart As New LocalGateway
             cart.Merchant.URL_Live = mLiveURL
             cart.Merchant.URL_Test = mTestURL
-            cart.Merchant.URL_Other = StrBuff
+            cart.Merchant.URL_Other = mOtherURL
 
             ' **************************************
             ' ** Set the Transaction Mode

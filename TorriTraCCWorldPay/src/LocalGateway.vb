@@ -1,5 +1,4 @@
 Imports System.Web
-Imports System.Text
 ''' <summary>
 ''' Summary of LocalGateway.
 ''' </summary>
@@ -39,7 +38,7 @@ Public Class LocalGateway
     ''' fails. False is also returned when the reply cannot be parsed.
     ''' </summary>
     Public Overrides Function Process() As Boolean
-        If Not preValidate() Then
+        If Not PreValidate() Then
             Return False
         End If
 
@@ -64,7 +63,7 @@ Public Class LocalGateway
             Case TransactionTypes.Auth_Only, TransactionTypes.Auth_Capture
                 ReDim Fields(8, 1)
 
-                Fields(0, 0) = Me.Merchant.Id
+                Fields(0, 0) = Me.Merchant.ID
                 Fields(0, 1) = "Merchant.ID"
 
                 Fields(1, 0) = Me.Merchant.Password
@@ -76,7 +75,7 @@ Public Class LocalGateway
                 Fields(3, 0) = Me.Transaction.CurrencyCode
                 Fields(3, 1) = "Transaction.CurrencyCode"
 
-                Fields(4, 0) = Me.Transaction.OrderId
+                Fields(4, 0) = Me.Transaction.OrderID
                 Fields(4, 1) = "Transaction.OrderID"
 
                 Fields(5, 0) = Me.CreditCard.Number
@@ -91,13 +90,13 @@ Public Class LocalGateway
                 Fields(8, 0) = Me.CreditCard.NameOnCard
                 Fields(8, 1) = "CreditCard.NameOnCard"
                 Return MyBase.preValidate(Fields)
-            ' Capture and credit need 5 fields, including Transaction.Id. No card or customer
+            ' Capture and credit need 5 fields, including Transaction.ID. No card or customer
             ' data is checked here.
             Case TransactionTypes.Capture_Only, TransactionTypes.Prior_Auth_Capture, TransactionTypes.Credit
 
                 ReDim Fields(4, 1)
 
-                Fields(0, 0) = Me.Merchant.Id
+                Fields(0, 0) = Me.Merchant.ID
                 Fields(0, 1) = "Merchant.ID"
 
                 Fields(1, 0) = Me.Merchant.Password
@@ -109,7 +108,7 @@ Public Class LocalGateway
                 Fields(3, 0) = Me.Transaction.CurrencyCode
                 Fields(3, 1) = "Transaction.CurrencyCode"
 
-                Fields(4, 0) = Me.Transaction.Id
+                Fields(4, 0) = Me.Transaction.ID
                 Fields(4, 1) = "Transaction.ID"
 
                 Return MyBase.preValidate(Fields)
@@ -174,7 +173,7 @@ Public Class LocalGateway
                 Me.propertyList.Add("authPW", Me.Merchant.Password)
                 Me.propertyList.Add("amount", Me.Transaction.Amount)
                 Me.propertyList.Add("currency", Me.Transaction.CurrencyCode)
-                Me.propertyList.Add("transId", Me.Transaction.Id)
+                Me.propertyList.Add("transId", Me.Transaction.ID)
                 ' Credit sends "refund-partial", and both capture types send "postAuth-full".
                 ' The amount is included in both cases.
                 If Me.Transaction.Type = TransactionTypes.Credit Then
@@ -250,7 +249,6 @@ Public Class LocalGateway
             System.Web.HttpContext.Current.Trace.Write(theResponse)
         End If
 
-        Dim theCounter As Integer = 0
         Try
             Dim responseParts() As String = Split(theResponse, ",")
 
@@ -286,7 +284,7 @@ Public Class LocalGateway
             ' The exception text goes to Errors, which ProcessCard reports with an "ERROR: "
             ' prefix.
             Me.Response._Approved = False
-            Me.Errors._Message = ex.Message.ToString()
+            Me.Errors._Message = ex.Message
             Return False
         End Try
         Return True

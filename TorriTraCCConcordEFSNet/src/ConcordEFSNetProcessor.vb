@@ -256,9 +256,8 @@ Public Class ConcordEFSNetProcessor
             ' was successful
             Select Case responseCode
 
-                ' ResponseCode "0" means approved. The string is compared as a number, so a
-                ' non-numeric code throws and ends in the catch. This includes the empty
-                ' string left by the "V" branch.
+                ' ResponseCode "0" means approved. The code is compared as a string with "0", so
+                ' any other code, and the empty string left by the "V" branch, ends in Case Else.
                 Case 0
                     success = True
                     ' Approved and declined results both copy the processor's transaction
